@@ -1,0 +1,69 @@
+Imports System.Data
+Imports System.Data.SqlClient
+Imports Cylaza.Core
+Imports Cylaza.Mediware.CAS.Domain
+Imports System.Web.Script.Services
+Imports System.Web.Services
+Imports GenFunctions
+
+Partial Class BL_AjaxRequest
+    Inherits System.Web.UI.Page
+
+#Region "Get Procedure Alias"
+    Private Sub Billing_GetProcedureAliasList(ByVal MhCode As String, ByVal OuCode As String, Optional ByVal SearchVal As String = "")
+        Dim objBillingBLL As New BillingBLL
+        Dim result As New DataTable
+
+        Dim str As New Text.StringBuilder
+        Dim PDN_RATE As Decimal = "0.00"
+        Dim _PDN_RATE As String
+        Dim QTY As Decimal = "1"
+        _PDN_RATE = ""
+        Try
+            result = objBillingBLL.GetProcedureAliasList(MhCode, OuCode, SearchVal)
+            If result.Rows.Count > 0 Then
+                str.AppendLine("<Ul>")
+                For Each rowitem As DataRow In result.Rows
+                    ' Missing rates count as zero rather than failing conversion.
+                    If IsNothing(rowitem("PDN_RATE")) OrElse IsDBNull(rowitem("PDN_RATE")) Then
+                        _PDN_RATE = "0.00"
+                    Else
+                        _PDN_RATE = rowitem("PDN_RATE")
+                    End If
+
+                    ' Trim("D") strips leading and trailing D characters before conversion; QTY is
+                    ' 1, so "150.00" gives 150.00.
+                    PDN_RATE = Convert.ToDecimal(_PDN_RATE.Trim.Trim("D")) * Convert.ToDecimal(QTY.ToString.Trim.Trim("D"))
+                    ' SearchVal is HTML-encoded like the alias so highlighting matches the encoded
+                    ' text.
+                    str.AppendLine("<li>" & _
+                            "<a href='javascript:void(0)' onclick=" & """" & "javascript:InsertProcCodeList('" & JsArg(rowitem("PDC_ALIAS")) & "','" & Server.UrlEncode(rowitem("PDC_DESC")) & "','" & JsArg(rowitem("PD_CODE")) & "','" & JsArg(rowitem("PDN_RATE")) & "','" & Server.UrlEncode(rowitem("PCC_DESC")) & "','" & JsArg(rowitem("insured")) & "','" & JsArg(rowitem("SC_APPROVALREQ")) & "','" & QTY.ToString & "','" & PDN_RATE.ToString & "','" & JsArg(rowitem("SC_APPROVALREQ")) & "','" & JsArg(rowitem("Slno")) & "','" & JsArg(rowitem("PCC_TYPE")) & "');" & """" & ">" & GenFunction.HighlightWord(Server.HtmlEncode(rowitem("PDC_ALIAS").ToString), Server.HtmlEncode(SearchVal), "") & "</a>" & _
+                            "</li>")
+                Next
+                str.AppendLine("</Ul>")
+            Else
+                str.AppendLine("<Ul>")
+                str.AppendLine("<li>" & _
+                        "<a><span style='color:red'>No Data Found</span></a>" & _
+                        "</li>")
+                str.AppendLine("</Ul>")
+            End If
+            ' Written only after every row is built, so a failing row sends no partial list.
+            Response.Write(str.ToString)
+
+        Catch ex As Exception
+            Dim objGenFun As New GenFunctions.GenFunction
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
+    Private Function JsArg(ByVal value As Object) As String
+        ' JavaScript-encode first so the value stays inside its single-quoted string, then
+        ' attribute-encode because the call sits in a double-quoted onclick; the browser undoes
+        ' the attribute encoding before running the script.
+        Return System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
+    End Function
+
+#End Region
+
+End Class
