@@ -70,7 +70,7 @@ Partial Public Class BL_AjaxRequest
                     ' fifth of March is written 05/03 followed by the four-digit year. TRUNC drops
                     ' the time part, so an admission at any hour of _Date counts. Rows need a null
                     ' IPD_DISC and a null IPC_STATUS.
-                    ObjDIPPatient = objPatientFeedBackBLL.GetInPatientListFrontDesk("AND TRUNC(IPADMISS.IPD_DATE) <= TO_DATE ('" & _Date.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & "',  'dd/MM/yyyy') AND IPADMISS.IPD_DISC is null AND IPADMISS.IPC_STATUS is null", "")
+                    ObjDIPPatient = objPatientFeedBackBLL.GetInPatientListFrontDesk("AND TRUNC(IPADMISS.IPD_DATE) <= TO_DATE ('" & _Date.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',  'dd/MM/yyyy') AND IPADMISS.IPD_DISC is null AND IPADMISS.IPC_STATUS is null", "")
                     stbHtml.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='height: 408px;width:100%;'>")
                     stbHtml.AppendLine("   <h1>IP Patients List</h1>")
                     stbHtml.AppendLine("   " & vbTab & "<div id='DivOutPatListPending' style='height:362px'>")
@@ -170,7 +170,7 @@ Partial Public Class BL_AjaxRequest
                 Case "D"
                     ' Rows need IPC_DICREQSTATUS = 'Y' and at least one DISREQUESTDETL row whose
                     ' REQ_DATE falls on _Date. The admission date is not filtered here.
-                    ObjDIPPatient = objPatientFeedBackBLL.GetInPatientListFrontDesk("AND  IPADMISS.IPC_DICREQSTATUS ='Y' AND IPADMISS.IP_NO in (SELECT IP_NO FROM DISREQUESTDETL WHERE TRUNC(DISREQUESTDETL.REQ_DATE) =TO_DATE ('" & _Date.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & "',  'dd/MM/yyyy')) ", "")
+                    ObjDIPPatient = objPatientFeedBackBLL.GetInPatientListFrontDesk("AND  IPADMISS.IPC_DICREQSTATUS ='Y' AND IPADMISS.IP_NO in (SELECT IP_NO FROM DISREQUESTDETL WHERE TRUNC(DISREQUESTDETL.REQ_DATE) =TO_DATE ('" & _Date.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',  'dd/MM/yyyy')) ", "")
                     stbHtml.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='height: 408px;width:100%;'>")
                     stbHtml.AppendLine("   <h1>Discharge Requested IP Patients List</h1>")
                     stbHtml.AppendLine("   " & vbTab & "<div id='DivOutPatListPending' style='height:362px'>")

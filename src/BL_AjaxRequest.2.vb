@@ -10,9 +10,12 @@ Partial Class BL_AjaxRequest
     Inherits System.Web.UI.Page
 
 #Region "Get Procedure Alias"
-    Private Sub Billing_GetProcedureAliasList(ByVal MhCode As String, ByVal OuCode As String, Optional ByVal SearchVal As String = "")
+    ''' <summary>
+    ''' Writes the procedures of result, or when none are given those of GetProcedureAliasList, as a
+    ''' list whose items call InsertProcCodeList.
+    ''' </summary>
+    Private Sub Billing_GetProcedureAliasList(ByVal MhCode As String, ByVal OuCode As String, Optional ByVal SearchVal As String = "", Optional ByVal result As DataTable = Nothing)
         Dim objBillingBLL As New BillingBLL
-        Dim result As New DataTable
 
         Dim str As New Text.StringBuilder
         Dim PDN_RATE As Decimal = "0.00"
@@ -20,7 +23,7 @@ Partial Class BL_AjaxRequest
         Dim QTY As Decimal = "1"
         _PDN_RATE = ""
         Try
-            result = objBillingBLL.GetProcedureAliasList(MhCode, OuCode, SearchVal)
+            If result Is Nothing Then result = objBillingBLL.GetProcedureAliasList(MhCode, OuCode, SearchVal)
             If result.Rows.Count > 0 Then
                 str.AppendLine("<Ul>")
                 For Each rowitem As DataRow In result.Rows
@@ -51,6 +54,19 @@ Partial Class BL_AjaxRequest
             ' Written only after every row is built, so a failing row sends no partial list.
             Response.Write(str.ToString)
 
+        Catch ex As Exception
+            Dim objGenFun As New GenFunctions.GenFunction
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The alias list priced by scheme schemeCode (see BillingBLL.GetProcedureAliasListBySchemeCode);
+    ''' the category comes in the request's pccode.
+    ''' </summary>
+    Private Sub Billing_GetProcedureAleasListBySchemeCode(ByVal MhCode As String, ByVal OuCode As String, ByVal schemeCode As String, ByVal ipop As String, ByVal schemeonly As String, ByVal outletwiseitem As String, ByVal aliasbased As String, ByVal categseletion As String, ByVal Billmode As String, ByVal searchval As String)
+        Try
+            Billing_GetProcedureAliasList(MhCode, OuCode, searchval, New BillingBLL().GetProcedureAliasListBySchemeCode(MhCode, OuCode, schemeCode, ipop, schemeonly, outletwiseitem, aliasbased, categseletion, Billmode, searchval, Request("pccode")))
         Catch ex As Exception
             Dim objGenFun As New GenFunctions.GenFunction
             objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")

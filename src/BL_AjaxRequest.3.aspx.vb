@@ -30,7 +30,7 @@ Partial Class BL_AjaxRequest
         Try
 
             If CType(Request("CustCode"), String) <> "" Then
-                strSql = " CUC_NAME like '%" & sWord.ToUpper().Replace("'", "''") & "%' AND CU_CODE='" & CType(Request("CustCode"), String).Trim.Replace("'", "''") & "')"
+                strSql = " CUC_NAME like '%" & sWord.ToUpper().Replace("'", "''") & "%' AND CU_CODE='" & CType(Request("CustCode"), String).Trim.Replace("'", "''") & "'"
             Else
                 strSql = " CUC_NAME like '%" & sWord.ToUpper().Replace("'", "''") & "%'"
             End If
@@ -69,7 +69,7 @@ Partial Class BL_AjaxRequest
         Try
 
             If CType(Request("PacCode"), String) <> "" Then
-                strSql = " PKC_DESC like '%" & sWord.ToUpper().Replace("'", "''") & "%' AND PK_CODE='" & CType(Request("PacCode"), String).Trim.Replace("'", "''") & "')"
+                strSql = " PKC_DESC like '%" & sWord.ToUpper().Replace("'", "''") & "%' AND PK_CODE='" & CType(Request("PacCode"), String).Trim.Replace("'", "''") & "'"
             Else
                 strSql = " PKC_DESC like '%" & sWord.ToUpper().Replace("'", "''") & "%'"
             End If
@@ -177,16 +177,19 @@ Partial Class BL_AjaxRequest
             Call New GenFunction().AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
-    Private Sub Billing_GetProcedureList(ByVal MhCode As String, ByVal OuCode As String, Optional ByVal SearchVal As String = "")
+    ''' <summary>
+    ''' Writes the procedures of oDtDet, or when none are given those of GetProcedureList, as a list
+    ''' whose items call InsertProcList.
+    ''' </summary>
+    Private Sub Billing_GetProcedureList(ByVal MhCode As String, ByVal OuCode As String, Optional ByVal SearchVal As String = "", Optional ByVal oDtDet As DataTable = Nothing)
         Dim oBillingBll As New BillingBLL
-        Dim oDtDet As New DataTable
         Dim StrReturn As New StringBuilder
         Dim Amount As Decimal = "0.00"
         Dim decRate As String
         Dim decUnit As Decimal = "1"
         decRate = ""
         Try
-            oDtDet = oBillingBll.GetProcedureList(MhCode, OuCode, SearchVal.Replace("'", "''"))
+            If oDtDet Is Nothing Then oDtDet = oBillingBll.GetProcedureList(MhCode, OuCode, SearchVal.Replace("'", "''"))
             If oDtDet.Rows.Count > 0 Then
                 StrReturn.AppendLine("<Ul>")
                 For Each drow As DataRow In oDtDet.Rows
@@ -205,6 +208,16 @@ Partial Class BL_AjaxRequest
                 StrReturn.AppendLine("</Ul>")
             End If
             Response.Write(StrReturn.ToString())
+        Catch ex As Exception
+            Call New GenFunction().AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+    ''' <summary>
+    ''' The procedure list priced by scheme schemeCode (see BillingBLL.GetProcedureListBySchemeCode).
+    ''' </summary>
+    Private Sub Billing_GetProcedureListBySchemeCode(ByVal MhCode As String, ByVal OuCode As String, ByVal schemeCode As String, ByVal ipop As String, ByVal schemeonly As String, ByVal outletwiseitem As String, ByVal rccode As String, ByVal pccode As String, ByVal Billmode As String, ByVal searchval As String, ByVal aliasentry As String, ByVal catselstatus As String, ByVal ouletitem As String, ByVal schemeproc As String)
+        Try
+            Billing_GetProcedureList(MhCode, OuCode, searchval, New BillingBLL().GetProcedureListBySchemeCode(MhCode, OuCode, schemeCode, ipop, schemeonly, outletwiseitem, rccode, pccode, Billmode, searchval, aliasentry, catselstatus, ouletitem, schemeproc))
         Catch ex As Exception
             Call New GenFunction().AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try

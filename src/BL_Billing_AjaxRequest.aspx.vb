@@ -95,6 +95,20 @@ Partial Public Class BL_AjaxRequest
                     Param_GetOutlet(Request("MhCode"), Request("searchval"))
                 Case "Param_GetCategory"
                     Param_GetCategory(Request("searchval"))
+                Case "EMR_EmployeeList"
+                    EMR_EmployeeList(Request("Word"))
+                Case "FB_GetOptionList"
+                    FB_GetOptionList(Request("Word"))
+                Case "FB_GetPendingFeedBacksForCancel"
+                    FB_GetPendingFeedBacksForCancel(Request("Date"), Request("TDate"), Request("Type"), Request("ptno"), Request("Flag"), Request("Mode"))
+                Case "FB_GetPatientsForFbGeneration"
+                    FB_GetPatientsForFbGeneration(Request("Date"), Request("Type"))
+                Case "FB_GetPatientsList"
+                    FB_GetPatientsList(Request("Date"), Request("Type"))
+                Case "EMR_GetDateTime"
+                    EMR_GetDateTime()
+                Case "EMR_LoadPatientInfo"
+                    EMR_LoadPatientInfo(Request("pt_no"))
 
             End Select
 

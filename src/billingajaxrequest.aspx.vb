@@ -523,13 +523,4 @@ Partial Class BL_AjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Convert.ToString turns Nothing and DBNull into an empty string before encoding, so null
-    ''' database fields render as empty cells instead of throwing. Every database value put into
-    ''' markup or attributes should pass through here.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return System.Web.HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
 End Class

@@ -1,0 +1,74 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class SettingsBLL
+
+        ''' <summary>
+        ''' The hospital's settings, from the one row of HOSPITALSETTINGS.
+        ''' </summary>
+        Public Function GetHospitalSettings() As HospitalSettingsDto
+            Dim row As DataRow = GetTable("SELECT WEBIMAGEPATH, APPOINTMENTMODE FROM HOSPITALSETTINGS").Rows(0)
+            Return New HospitalSettingsDto With {.WebImagePath = row("WEBIMAGEPATH").ToString(), .AppointmentMode = CInt(row("APPOINTMENTMODE"))}
+        End Function
+
+        ''' <summary>
+        ''' Every patient type; the page passes empty codes.
+        ''' </summary>
+        Public Function Getpatienttype(ByVal PtCode As String, ByVal PtDesc As String) As DataTable
+            Return GetTable("SELECT PT_CODE, PTC_DESC FROM PATIENTTYPE ORDER BY PTC_DESC")
+        End Function
+
+    End Class
+
+    Public Class SalutationBLL
+
+        Public Function RetrieveAsDt() As DataTable
+            Return GetTable("SELECT SA_CODE AS SaCode, SAC_ALIAS AS SaAlias, SAC_SEX FROM SALUTATION ORDER BY SAC_ALIAS")
+        End Function
+
+    End Class
+
+    Public Class HospitalBLL
+
+        Public Function Retrieve(ByVal Criteria As Criteria) As List(Of HospitalDto)
+            Dim list As New List(Of HospitalDto)
+            For Each row As DataRow In GetTable("SELECT MHN_DECIMAL FROM HOSPITAL ORDER BY MH_CODE").Rows
+                list.Add(New HospitalDto With {.HospitalDecimal = CInt(row("MHN_DECIMAL"))})
+            Next
+            Return list
+        End Function
+
+    End Class
+
+    Public Class HouseKeepingBLL
+
+        ''' <summary>
+        ''' Employees, for a fragment that starts with "AND".
+        ''' </summary>
+        Public Function GetEmployee(ByVal ModuleCode As String, ByVal DeptCode As String, ByVal sWhere As String) As DataTable
+            Return GetTable("SELECT EM_CODE AS EMPCODE, EMC_NAME AS EMPNAME FROM EMPMASTER WHERE 1 = 1 " & sWhere & " ORDER BY EMC_NAME")
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' Business classes that the page creates but calls nothing on.
+    ''' </summary>
+    Public Class OutPatientBLL
+    End Class
+
+    Public Class AppointmentBLL
+    End Class
+
+    Public Class ReferenceBLL
+    End Class
+
+    Public Class InvestigationBLL
+    End Class
+
+    Public Class DoctorBLL
+    End Class
+
+    Public Class InPatientBLL
+    End Class
+
+End Namespace
