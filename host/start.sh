@@ -22,7 +22,11 @@ nohup fastcgi-mono-server4 /applications=/:"$top" /socket=tcp:127.0.0.1:9000 > .
 echo $! > .data/fastcgi.pid
 nginx -p "$top/" -c host/nginx.conf
 for _ in $(seq 60); do
-  curl -sf http://127.0.0.1:8080/Billing/BillingAjaxRequest.aspx >/dev/null && break
+  if curl -sf http://127.0.0.1:8080/Billing/BillingAjaxRequest.aspx >/dev/null; then
+    echo "Site up at http://127.0.0.1:8080/"
+    exit 0
+  fi
   sleep 1
 done
-echo "Site up at http://127.0.0.1:8080/"
+echo "The site did not answer; see .data/fastcgi.log and .data/nginx-error.log" >&2
+exit 1
