@@ -12,7 +12,8 @@ Namespace GenFunctions
 
         ''' <summary>
         ''' Appends the message, and the exception's details when there is one, with a time stamp to
-        ''' App_Data/ErrorLog.txt under the site root.
+        ''' App_Data/ErrorLog.txt under the site root. The two trailing arguments, empty in every
+        ''' call, are not written.
         ''' </summary>
         Public Sub AddToLogFile(ByVal Message As String, Optional ByVal ex As Exception = Nothing, Optional ByVal ModuleName As String = "", Optional ByVal UserCode As String = "")
             Dim folder As String = HostingEnvironment.MapPath("~/App_Data")
@@ -22,9 +23,9 @@ Namespace GenFunctions
 
         ''' <summary>
         ''' Wraps each occurrence of Word in Text, whatever its case, in a highlight span. An empty
-        ''' word leaves the text as it is.
+        ''' word leaves the text as it is. The third argument, empty in every call, is not used.
         ''' </summary>
-        Public Shared Function HighlightWord(ByVal Text As String, ByVal Word As String, Optional ByVal CssClass As String = "") As String
+        Public Shared Function HighlightWord(ByVal Text As String, ByVal Word As String, Optional ByVal Reserved As String = "") As String
             If String.IsNullOrEmpty(Word) Then Return Text
             Return Regex.Replace(Text, Regex.Escape(Word), "<span class='highlight'>$0</span>", RegexOptions.IgnoreCase)
         End Function
