@@ -7,6 +7,8 @@ cd "$top"
 [ -f .data/fastcgi.pid ] && kill "$(cat .data/fastcgi.pid)" 2>/dev/null
 rm -f .data/fastcgi.pid
 if [ "${1:-}" != web ] && [ -f .data/mysqld.pid ]; then
-  kill "$(cat .data/mysqld.pid)" 2>/dev/null
+  pid=$(cat .data/mysqld.pid)
+  kill "$pid" 2>/dev/null
+  for _ in $(seq 60); do kill -0 "$pid" 2>/dev/null || break; sleep 0.5; done
 fi
 true
