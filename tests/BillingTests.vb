@@ -336,7 +336,7 @@ Public Class BillingTests
         OpenCounter("Y")
         Assert.Equal("6 4 2 1 2 1 1 0", Summary(Ask("BL-DashBoard", "Type", "", "Date", "")))
         ' Another day's dashboard holds that day's bills.
-        Assert.Contains(totals & "99.00</td>", Ask("BL-DashBoard", "Type", "", "Date", DateTime.Today.AddDays(-1).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)))
+        Assert.Contains(totals & "99.00</td>", Ask("BL-DashBoard", "Type", "", "Date", Day(-1)))
     End Sub
 
     <Fact>
@@ -371,7 +371,7 @@ Public Class BillingTests
         Assert.DoesNotContain(">1002 <", html)
         Assert.Contains("No Bills !", Search(BillNo:="9999"))
         ' A range takes the bills of every day in it.
-        Assert.Contains(">1003 <", Search(DateTime.Today.AddDays(-3).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "", Today))
+        Assert.Contains(">1003 <", Search(Day(-3), "", Day()))
     End Sub
 
     <Fact>

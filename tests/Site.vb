@@ -68,7 +68,10 @@ Public MustInherit Class SiteTest
         Return (Text.Length - Text.Replace(Part, "").Length) \ Part.Length
     End Function
 
-    Protected Shared ReadOnly Property Today As String = DateTime.Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+    ''' <summary>The day Offset days from today, written in Format as the page writes dates.</summary>
+    Protected Shared Function Day(Optional ByVal Offset As Integer = 0, Optional ByVal Format As String = "dd/MM/yyyy") As String
+        Return DateTime.Today.AddDays(Offset).ToString(Format, Globalization.CultureInfo.InvariantCulture)
+    End Function
 
     ''' <summary>The site's error log, App_Data/ErrorLog.txt at the checkout's root.</summary>
     Protected Shared Function ErrorLog() As String
