@@ -137,9 +137,9 @@ Partial Public Class BL_AjaxRequest
                 If IsDBNull(dr.Item("PATIENTPHOTO")) Then
                     sb.AppendLine("<img src='../img/nophoto.png' style='width:20px;height:auto;' id='imgPatient' class='PLink' data-ptno='" & dr.Item("PT_NO") & "'/>")
                 Else
-                    sb.AppendLine("<img src='" & objHospitalSettingsDto.WebImagePath & "/PatientPhoto/" & dr.Item("PATIENTPHOTO") & "' style='width:20px;height:auto;' id='imgPatient' class='PLink' data-ptno='" & dr.Item("PT_NO") & "'   data-docode='" & dr.Item("DO_CODE") & "'/>")
+                    sb.AppendLine("<img src='" & objHospitalSettingsDto.WebImagePath & "/PatientPhoto/" & HtmlText(dr.Item("PATIENTPHOTO")) & "' style='width:20px;height:auto;' id='imgPatient' class='PLink' data-ptno='" & dr.Item("PT_NO") & "'   data-docode='" & dr.Item("DO_CODE") & "'/>")
                 End If
-                sb.AppendLine("<span class='spnPatientName'>" & dr.Item("SAC_ALIAS").ToString.Replace(".", "") & ". " & dr.Item("PTC_NAME") & "</span></td>")
+                sb.AppendLine("<span class='spnPatientName'>" & HtmlText(dr.Item("SAC_ALIAS").ToString.Replace(".", "")) & ". " & HtmlText(dr.Item("PTC_NAME")) & "</span></td>")
                 If Not IsDBNull(dr.Item("BMC_IPOP")) Then
                     Dim objType As String = dr.Item("BMC_IPOP").ToString
                     If objType = "O" Then

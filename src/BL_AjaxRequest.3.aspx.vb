@@ -108,12 +108,12 @@ Partial Class BL_AjaxRequest
         Try
 
             If CType(Request("PatientCode"), String) <> "" Then
-                strSql = " PTC_DESC like '%" & sWord.ToUpper().Replace("'", "''") & "%' AND PT_CODE='" & CType(Request("PatientCode"), String).Trim & "')"
+                strSql = " PTC_DESC like '%" & sWord.ToUpper().Replace("'", "''") & "%' AND PT_CODE='" & CType(Request("PatientCode"), String).Trim.Replace("'", "''") & "'"
             Else
                 strSql = " PTC_DESC like '%" & sWord.ToUpper().Replace("'", "''") & "%'"
             End If
 
-            otbl = oSettingsBLL.Getpatienttype("", "")
+            otbl = oSettingsBLL.Getpatienttype(strSql, "")
 
             If otbl.Rows.Count > 0 Then
                 StrReturn.AppendLine("<Ul>")
@@ -204,7 +204,7 @@ Partial Class BL_AjaxRequest
                 StrReturn.AppendLine("</Ul>")
             Else
                 StrReturn.AppendLine("<Ul>")
-                StrReturn.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                StrReturn.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 StrReturn.AppendLine("</Ul>")
             End If
             Response.Write(StrReturn.ToString())
@@ -231,12 +231,12 @@ Partial Class BL_AjaxRequest
             If oDtDet.Rows.Count > 0 Then
                 StrReturn.AppendLine("<Ul>")
                 For Each drow As DataRow In oDtDet.Rows
-                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertLabList('" & drow("LBC_DESC") & "','" & drow("LB_CODE") & "');"">" + GenFunction.HighlightWord(drow("LBC_DESC").ToString(), SearchVal, "") & "</a></li>")
+                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertLabList('" & JsArg(drow("LBC_DESC")) & "','" & drow("LB_CODE") & "');"">" + GenFunction.HighlightWord(drow("LBC_DESC").ToString(), SearchVal, "") & "</a></li>")
                 Next
                 StrReturn.AppendLine("</Ul>")
             Else
                 StrReturn.AppendLine("<Ul>")
-                StrReturn.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                StrReturn.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 StrReturn.AppendLine("</Ul>")
             End If
             Response.Write(StrReturn.ToString())
@@ -253,12 +253,12 @@ Partial Class BL_AjaxRequest
             If oDtDet.Rows.Count > 0 Then
                 StrReturn.AppendLine("<Ul>")
                 For Each drow As DataRow In oDtDet.Rows
-                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDiscountAuthorityList('" & drow("DAC_DESC") & "','" & drow("DA_CODE") & "');"">" + GenFunction.HighlightWord(drow("DAC_DESC").ToString(), SearchVal, "") & "</a></li>")
+                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDiscountAuthorityList('" & JsArg(drow("DAC_DESC")) & "','" & drow("DA_CODE") & "');"">" + GenFunction.HighlightWord(drow("DAC_DESC").ToString(), SearchVal, "") & "</a></li>")
                 Next
                 StrReturn.AppendLine("</Ul>")
             Else
                 StrReturn.AppendLine("<Ul>")
-                StrReturn.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                StrReturn.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 StrReturn.AppendLine("</Ul>")
             End If
             Response.Write(StrReturn.ToString())

@@ -36,7 +36,7 @@ Partial Public Class BL_AjaxRequest
                 sb.AppendLine("</Ul>")
             Else
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
 
@@ -73,7 +73,7 @@ Partial Public Class BL_AjaxRequest
                 sb.AppendLine("</Ul>")
             Else
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
 
@@ -105,7 +105,7 @@ Partial Public Class BL_AjaxRequest
                 sb.AppendLine("</Ul>")
             Else
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
 
@@ -136,7 +136,7 @@ Partial Public Class BL_AjaxRequest
                 sb.AppendLine("</Ul>")
             Else
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
 

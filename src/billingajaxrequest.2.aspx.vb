@@ -35,13 +35,13 @@ Partial Public Class BL_AjaxRequest
             Strui.AppendLine("<div id='divPatDG' style='width:100%;margin-bottom: 20px;'>")
             Strui.AppendLine(" <img  id='PatimgPhoto' class='LGShadow LGBorder' ")
             If IsDBNull(ds.Rows(0)("PatientPhoto")) = False Then
-                Strui.AppendLine("src='" & HspSettings.WebImagePath & "\PatientPhoto\" & ds.Rows(0)("PatientPhoto") & "'")
+                Strui.AppendLine("src='" & HspSettings.WebImagePath & "\PatientPhoto\" & HtmlText(ds.Rows(0)("PatientPhoto")) & "'")
             Else
                 Strui.AppendLine("src='../Img/nophoto.png'")
             End If
             Strui.AppendLine("style='padding: 4px;border-color: rgb(168, 168, 168);margin-bottom: 5px;height:88px;float:left; margin-right:10px' align='middle'>")
             Strui.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & ds.Rows(0)("PT_NO") & "</div>")
-            Strui.AppendLine("  <div id='lblPatName' style='font-weight: bold;color: rgb(11, 172, 248);'>" & StrConv(ds.Rows(0)("PTC_TITLE").ToString().Replace(".", "") + ". " & ds.Rows(0)("PTC_PTNAME"), vbProperCase) & " </div>")
+            Strui.AppendLine("  <div id='lblPatName' style='font-weight: bold;color: rgb(11, 172, 248);'>" & HtmlText(StrConv(ds.Rows(0)("PTC_TITLE").ToString().Replace(".", "") + ". " & ds.Rows(0)("PTC_PTNAME"), vbProperCase)) & " </div>")
 
             If Not IsDBNull(ds.Rows(0)("PTD_DOB")) Then
                 Strui.AppendLine(" <div id='lblPatDOB'>" + GetGender(CStr(ds.Rows(0)("PTC_SEX"))) & ", " & GF.GetDateString(ds.Rows(0)("PTD_DOB"), "dd/MM/yyyy") & "</div>")
@@ -156,7 +156,7 @@ Partial Public Class BL_AjaxRequest
                 sb.AppendLine(" <td width='20%'>OPD</td>")
                 sb.AppendLine("<td>")
                 sb.AppendLine(" <span id='DoctorContentPlaceHolder_lblopd' >" + dt.Rows(0)("OPDC_DESC").ToString + "</span>")
-                sb.AppendLine("  <input id=OPDcode' type='hidden'  value=" + dt.Rows(0)("BCC_OPDCODE").ToString + " />")
+                sb.AppendLine("  <input id='OPDcode' type='hidden'  value=" + dt.Rows(0)("BCC_OPDCODE").ToString + " />")
                 sb.AppendLine("</td>")
             End If
             sb.AppendLine("<td>")
@@ -200,13 +200,13 @@ Partial Public Class BL_AjaxRequest
             Strui.AppendLine("<div id='divPatDG' style='width:100%;margin-bottom: 20px;'>")
             Strui.AppendLine(" <img  id='PatimgPhoto' class='LGShadow LGBorder' ")
             If IsDBNull(ds.Rows(0)("PatientPhoto")) = False Then
-                Strui.AppendLine("src='" & HspSettings.WebImagePath & "\PatientPhoto\" & ds.Rows(0)("PatientPhoto") & "'")
+                Strui.AppendLine("src='" & HspSettings.WebImagePath & "\PatientPhoto\" & HtmlText(ds.Rows(0)("PatientPhoto")) & "'")
             Else
                 Strui.AppendLine("src='../Img/nophoto.png'")
             End If
             Strui.AppendLine("style='padding: 4px;border-color: rgb(168, 168, 168);margin-bottom: 5px;height:88px;float:left; margin-right:10px' align='middle'>")
             Strui.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & ds.Rows(0)("PT_NO") & "</div>")
-            Strui.AppendLine("  <div id='lblPatName' style='font-weight: bold;color:black;'>" & StrConv(ds.Rows(0)("PTC_PTNAME"), vbProperCase) & " </div>")
+            Strui.AppendLine("  <div id='lblPatName' style='font-weight: bold;color:black;'>" & HtmlText(StrConv(ds.Rows(0)("PTC_PTNAME"), vbProperCase)) & " </div>")
 
             Dim SEX1 As Object = ds.Rows(0)("PTC_SEX")
             If SEX1 = "M" Then

@@ -61,13 +61,13 @@ Public Class BillingTests
     End Sub
 
     <Fact>
-    Public Sub GetPatientTypeListsEveryType()
+    Public Sub GetPatientTypeListsTheTypesMatchingTheWord()
         Row("PATIENTTYPE", "GEN", "General")
         Row("PATIENTTYPE", "INS", "Insured")
         SignIn()
         Dim html As String = Ask("Billing_GetPatientType", "Word", "gen")
         Assert.Contains("InsertPatientType('General','GEN');""><span class='highlight'>Gen</span>eral", html)
-        Assert.Contains("InsertPatientType('Insured','INS')", html)
+        Assert.DoesNotContain("Insured", html)
     End Sub
 
     <Fact>
@@ -148,8 +148,10 @@ Public Class BillingTests
     Public Sub GetLabListListsLabsOrSaysNoDataFound()
         Row("LAB", "L1", "Main Lab")
         Row("LAB", "L2", "Micro Lab")
+        Row("LAB", "L3", "Children's Lab")
         SignIn()
         Dim html As String = Ask("Billing_GetLabList", "searchval", "lab")
+        Assert.Contains("InsertLabList('Children\u0027s Lab','L3')", html)
         Assert.Contains("InsertLabList('Main Lab','L1');"">Main <span class='highlight'>Lab</span>", html)
         Assert.Contains("InsertLabList('Micro Lab','L2')", html)
         Assert.Contains("No Data Found", Ask("Billing_GetLabList", "searchval", "xyz"))
@@ -159,8 +161,10 @@ Public Class BillingTests
     Public Sub DiscountAuthorityListsGiveTheirTwoClientCalls()
         Row("DISCAUTHORITY", "DA1", "Medical Director")
         Row("DISCAUTHORITY", "DA2", "Finance Director")
+        Row("DISCAUTHORITY", "DA3", "Director's Office")
         SignIn()
         Dim html As String = Ask("Billing_GetDiscAuthorityList", "searchval", "dir")
+        Assert.Contains("InsertDiscountAuthorityList('Director\u0027s Office','DA3')", html)
         Assert.Contains("InsertDiscountAuthorityList('Finance Director','DA2');"">Finance <span class='highlight'>Dir</span>ector", html)
         Assert.Contains("InsertDiscountAuthorityList('Medical Director','DA1')", html)
         html = Ask("Billing_GetAuthority", "searchval", "dir")
@@ -231,6 +235,7 @@ Public Class BillingTests
         SignIn()
         Dim html As String = Ask("BL_SetBLOPD", "oucode", "OU1")
         Assert.Contains("<span id='DoctorContentPlaceHolder_lblopd' >General OPD</span>", html)
+        Assert.Contains("<input id='OPDcode' type='hidden'", html)
         Assert.Contains("value='Y' />", html)
         html = Ask("BL_SetBLOPD", "oucode", "OU2")
         Assert.DoesNotContain("OPD", html)
@@ -246,6 +251,10 @@ Public Class BillingTests
         Assert.Contains(">John Smith </div>", html)
         Assert.Contains("src='/CAS/Images\PatientPhoto\john.jpg'", html)
         Assert.Contains("<div id='lblPatAge'>Male/ 45 Years, 2 Months, 3 Days</div>", html)
+        Oneil()
+        html = Ask("BL-LoadPatientInfo", "pt_no", "12")
+        Assert.Contains(">John O&#39;neil &amp; Son </div>", html)
+        Assert.Contains("src='/CAS/Images\PatientPhoto\o&#39;neil.jpg'", html)
     End Sub
 
     <Fact>
@@ -372,6 +381,10 @@ Public Class BillingTests
         Assert.Contains("No Bills !", Search(BillNo:="9999"))
         ' A range takes the bills of every day in it.
         Assert.Contains(">1003 <", Search(Day(-3), "", Day()))
+        Oneil()
+        html = Search()
+        Assert.Contains("<span class='spnPatientName'>Mr. JOHN O&#39;NEIL &amp; SON</span>", html)
+        Assert.Contains("<img src='/CAS/Images/PatientPhoto/o&#39;neil.jpg'", html)
     End Sub
 
     <Fact>

@@ -59,6 +59,11 @@ Public MustInherit Class SiteTest
         Row("PATIENT", "PT000013", "S2", "MARY JONES", "F", Nothing, "88888", Nothing, 0, 5, 0, "GEN", "British")
     End Sub
 
+    ''' <summary>Renames PT000012 JOHN O'NEIL &amp; SON, with photo o'neil.jpg.</summary>
+    Protected Shared Sub Oneil()
+        Sql("UPDATE PATIENT SET PTC_PTNAME = 'JOHN O''NEIL & SON', PATIENTPHOTO = 'o''neil.jpg' WHERE PT_NO = 'PT000012'")
+    End Sub
+
     ''' <summary>The figures of the summary boxes, in order.</summary>
     Protected Shared Function Summary(ByVal Html As String) As String
         Return String.Join(" ", Text.RegularExpressions.Regex.Matches(Html, "SummaryCount'>(\d+)<").Select(Function(m) m.Groups(1).Value))

@@ -11,10 +11,10 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         ''' <summary>
-        ''' Every patient type; the page passes empty codes.
+        ''' The patient types matching the page's fragment; PtDesc is passed empty and not used.
         ''' </summary>
-        Public Function Getpatienttype(ByVal PtCode As String, ByVal PtDesc As String) As DataTable
-            Return GetTable("SELECT PT_CODE, PTC_DESC FROM PATIENTTYPE ORDER BY PTC_DESC")
+        Public Function Getpatienttype(ByVal sWhere As String, ByVal PtDesc As String) As DataTable
+            Return GetTable("SELECT PT_CODE, PTC_DESC FROM PATIENTTYPE WHERE " & sWhere & " ORDER BY PTC_DESC")
         End Function
 
     End Class
