@@ -39,8 +39,8 @@ Partial Public Class BL_AjaxRequest
             ' and is only logged.
             Response.Write(sbFill.ToString)
         Catch ex As Exception
-            Dim _with5 As New GenFunction
-            _with5.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
+            Dim objGenFun As New GenFunction
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
         End Try
 
     End Sub
@@ -63,8 +63,8 @@ Partial Public Class BL_AjaxRequest
             End If
             Response.Write(sbFill.ToString)
         Catch ex As Exception
-            Dim _with5 As New GenFunction
-            _with5.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
+            Dim objGenFun As New GenFunction
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
         End Try
     End Sub
 

@@ -213,9 +213,9 @@ Partial Class BL_AjaxRequest
                     sb.AppendLine("        <th>Age/Gender</th>")
                     sb.AppendLine("        <th>Type</th>")
                     sb.AppendLine("        <th>Nationality</th>")
-                    ' The Token header and the Token cell in each row both depend on
-                    ' AppointmentMode = 1. They must change together or the columns shift.
-                    If HOS.AppointmentMode = 1 Then
+                    ' The Token header and the Token cell in each row both depend on the
+                    ' ServicePoint appointment mode. They must change together or the columns shift.
+                    If HOS.AppointmentMode = HospitalSettingsDto.AppointmentModes.ServicePoint Then
                         sb.AppendLine("        <th>Token</th>")
                     End If
                     sb.AppendLine("        <th>Consulting date</th>")
@@ -288,7 +288,7 @@ Partial Class BL_AjaxRequest
                         End If
 
                         sb.AppendLine("<td>" & HtmlText(drow("Nationality")) & "</td>")
-                        If HOS.AppointmentMode = 1 Then
+                        If HOS.AppointmentMode = HospitalSettingsDto.AppointmentModes.ServicePoint Then
                             sb.AppendLine("<td>" & HtmlText(drow("vsn_token")) & "</td>")
                         End If
                         If Not IsDBNull(drow("VSD_DATE")) Then

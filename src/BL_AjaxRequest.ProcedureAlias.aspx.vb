@@ -64,7 +64,7 @@ Partial Class BL_AjaxRequest
     ''' The alias list priced by scheme schemeCode (see BillingBLL.GetProcedureAliasListBySchemeCode);
     ''' the category comes in the request's pccode.
     ''' </summary>
-    Private Sub Billing_GetProcedureAleasListBySchemeCode(ByVal MhCode As String, ByVal OuCode As String, ByVal schemeCode As String, ByVal ipop As String, ByVal schemeonly As String, ByVal outletwiseitem As String, ByVal aliasbased As String, ByVal categseletion As String, ByVal Billmode As String, ByVal searchval As String)
+    Private Sub Billing_GetProcedureAliasListBySchemeCode(ByVal MhCode As String, ByVal OuCode As String, ByVal schemeCode As String, ByVal ipop As String, ByVal schemeonly As String, ByVal outletwiseitem As String, ByVal aliasbased As String, ByVal categseletion As String, ByVal Billmode As String, ByVal searchval As String)
         Try
             Billing_GetProcedureAliasList(MhCode, OuCode, searchval, New BillingBLL().GetProcedureAliasListBySchemeCode(MhCode, OuCode, schemeCode, ipop, schemeonly, outletwiseitem, aliasbased, categseletion, Billmode, searchval, Request("pccode")))
         Catch ex As Exception

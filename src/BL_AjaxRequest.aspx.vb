@@ -86,7 +86,7 @@ Partial Public Class BL_AjaxRequest
                 Case "Billing-GetProcedureAliasList"
                     Billing_GetProcedureAliasList(Request("MhCode"), Request("OuCode"), Request("searchval"))
                 Case "Billing-GetProcedureAleasListBySchemeCode"
-                    Billing_GetProcedureAleasListBySchemeCode(Request("MhCode"), Request("OuCode"), Request("schemeCode"), Request("ipop"), Request("ipop"), Request("outletwiseitem"), Request("aliasbased"), Request("categseletion"), Request("Billmode"), Request("searchval"))
+                    Billing_GetProcedureAliasListBySchemeCode(Request("MhCode"), Request("OuCode"), Request("schemeCode"), Request("ipop"), Request("ipop"), Request("outletwiseitem"), Request("aliasbased"), Request("categseletion"), Request("Billmode"), Request("searchval"))
                 Case "Billing_GetAuthority"
                     Billing_GetAuthority(Request("searchval"))
                 Case "Billing_GetCategory"
