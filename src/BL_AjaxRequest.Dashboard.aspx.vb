@@ -42,11 +42,11 @@ Partial Public Class BL_AjaxRequest
         Try
             Dim Bilflag As Boolean
             Dim mydtBillFin As New DataTable
-            Dim cashcount As Double = 0.00
-            Dim opCount As Double = 0.00
-            Dim reccredit As Double = 0.00
-            Dim curycredit As Double = 0.00
-            Dim impl As Double = 0.00
+            Dim cashTotal As Double = 0.00
+            Dim creditTotal As Double = 0.00
+            Dim opCreditTotal As Double = 0.00
+            Dim complimentaryTotal As Double = 0.00
+            Dim inpatientCreditTotal As Double = 0.00
             Dim frmDt As DateTime
             Bilflag = True
             If FromDate = "" Then
@@ -86,11 +86,11 @@ Partial Public Class BL_AjaxRequest
             End If
             mydtBillFin = BLBill.BL_DashBoard(WhereCond)
 
-            reccredit = 0.00
-            cashcount = 0.00
-            opCount = 0.00
-            curycredit = 0.00
-            impl = 0.00
+            opCreditTotal = 0.00
+            cashTotal = 0.00
+            creditTotal = 0.00
+            complimentaryTotal = 0.00
+            inpatientCreditTotal = 0.00
             objStrBuilder.AppendLine("<div id='DivDashBoardBL'>")
             objStrBuilder.AppendLine("   <h1>Todays Bills Summary</h1>")
             objStrBuilder.AppendLine("   	<div id='DivBilledDetails' style='Height:100%;' >")
@@ -115,18 +115,15 @@ Partial Public Class BL_AjaxRequest
                     Dim rowVal As String
                     rowVal = row("BMC_CACR").ToString()
                     If rowVal = "O" Then
-                        ' "O" goes to reccredit (OP Credit), "R" to opCount (Credit Bill) and "M"
-                        ' to curycredit (Complimentary). The variable names do not follow the
-                        ' labels.
-                        reccredit = reccredit + row("BMN_NETAMT")
+                        opCreditTotal = opCreditTotal + row("BMN_NETAMT")
                     ElseIf rowVal = "C" Then
-                        cashcount = cashcount + row("BMN_NETAMT")
+                        cashTotal = cashTotal + row("BMN_NETAMT")
                     ElseIf rowVal = "R" Then
-                        opCount = opCount + row("BMN_NETAMT")
+                        creditTotal = creditTotal + row("BMN_NETAMT")
                     ElseIf rowVal = "M" Then
-                        curycredit = curycredit + row("BMN_NETAMT")
+                        complimentaryTotal = complimentaryTotal + row("BMN_NETAMT")
                     ElseIf rowVal = "I" Then
-                        impl = impl + row("BMN_NETAMT")
+                        inpatientCreditTotal = inpatientCreditTotal + row("BMN_NETAMT")
                     End If
                 End If
             Next
@@ -138,7 +135,7 @@ Partial Public Class BL_AjaxRequest
             ' always describe the same set of bills.
             objStrBuilder.AppendLine("<td align ='right' style='width:20%;padding-right:3%;'>" & mydtBillFin.Select("[BMC_CACR]='O'").Count & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
-            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & reccredit.ToString("0.00") & "</td>")
+            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & opCreditTotal.ToString("0.00") & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("</tr>")
@@ -148,7 +145,7 @@ Partial Public Class BL_AjaxRequest
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("<td align ='right' style='width:20%;padding-right:3%;'>" & mydtBillFin.Select("[BMC_CACR]='C'").Count & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
-            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & cashcount.ToString("0.00") & "</td>")
+            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & cashTotal.ToString("0.00") & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("</tr>")
@@ -158,7 +155,7 @@ Partial Public Class BL_AjaxRequest
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("<td align ='right' style='width:20%;padding-right:3%;'>" & mydtBillFin.Select("[BMC_CACR]='R'").Count & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
-            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & opCount.ToString("0.00") & "</td>")
+            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & creditTotal.ToString("0.00") & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("</tr>")
@@ -168,7 +165,7 @@ Partial Public Class BL_AjaxRequest
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("<td align ='right' style='width:20%;padding-right:3%;'>" & mydtBillFin.Select("[BMC_CACR]='M'").Count & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
-            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & curycredit.ToString("0.00") & "</td>")
+            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & complimentaryTotal.ToString("0.00") & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("</tr>")
@@ -178,7 +175,7 @@ Partial Public Class BL_AjaxRequest
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("<td align ='right' style='width:20%;padding-right:3%;'>" & mydtBillFin.Select("[BMC_CACR]='I'").Count & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
-            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & impl.ToString("0.00") & "</td>")
+            objStrBuilder.AppendLine("<td align ='right' style='padding-right:3%;'>" & inpatientCreditTotal.ToString("0.00") & "</td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("<td style='width:5px'></td>")
             objStrBuilder.AppendLine("</tr>")
