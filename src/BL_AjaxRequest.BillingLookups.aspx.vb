@@ -17,10 +17,6 @@ Partial Class BL_AjaxRequest
 #End Region
 
     'Start Billing
-    Private Function JsAttributeArgument(ByVal value As String) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value))
-    End Function
-
     Private Sub Billing_GetCustomer(ByVal sWord As String)
         Dim oBillingBll As New BillingBLL
         Dim otbl As New DataTable
@@ -43,7 +39,7 @@ Partial Class BL_AjaxRequest
 
             If CType(Request("ctrlId"), String) <> "" Then
                 For Each drow As DataRow In otbl.Rows
-                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertCustomer('" + Server.UrlEncode(drow("CUC_NAME").ToString()) + "','" + JsAttributeArgument(Request("ctrlId")) + "','" & drow("CU_CODE") & "','" & drow("CUC_GSTIN") & "','" & drow("CUC_APPLYIGST").ToString() & "');"">" + GenFunction.HighlightWord(drow("CUC_NAME").ToString(), sWord, "") & IIf(drow("CUC_BLACKLISTED") = "Y", "<span class='Blacklisted'>Blacklisted</span>", "") & "</a></li>")
+                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertCustomer('" + Server.UrlEncode(drow("CUC_NAME").ToString()) + "','" + ScriptArgument(Request("ctrlId")) + "','" & drow("CU_CODE") & "','" & drow("CUC_GSTIN") & "','" & drow("CUC_APPLYIGST").ToString() & "');"">" + GenFunction.HighlightWord(drow("CUC_NAME").ToString(), sWord, "") & IIf(drow("CUC_BLACKLISTED") = "Y", "<span class='Blacklisted'>Blacklisted</span>", "") & "</a></li>")
                 Next
             Else
                 For Each drow As DataRow In otbl.Rows
@@ -82,7 +78,7 @@ Partial Class BL_AjaxRequest
 
             If CType(Request("ctrlId"), String) <> "" Then
                 For Each drow As DataRow In otbl.Rows
-                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPackage('" + drow("PKC_DESC").ToString().Replace("'", "\'") + "','" + JsAttributeArgument(Request("ctrlId")) + "','" & drow("PK_CODE") & "');"">" + GenFunction.HighlightWord(drow("PKC_DESC").ToString(), sWord, "") & "</a></li>")
+                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPackage('" + drow("PKC_DESC").ToString().Replace("'", "\'") + "','" + ScriptArgument(Request("ctrlId")) + "','" & drow("PK_CODE") & "');"">" + GenFunction.HighlightWord(drow("PKC_DESC").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each drow As DataRow In otbl.Rows
@@ -121,7 +117,7 @@ Partial Class BL_AjaxRequest
 
             If CType(Request("ctrlId"), String) <> "" Then
                 For Each drow As DataRow In otbl.Rows
-                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPatientType('" + drow("PTC_DESC").ToString().Replace("'", "\'") + "','" + JsAttributeArgument(Request("ctrlId")) + "','" & drow("PT_CODE") & "');"">" + GenFunction.HighlightWord(drow("PTC_DESC").ToString(), sWord, "") & "</a></li>")
+                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPatientType('" + drow("PTC_DESC").ToString().Replace("'", "\'") + "','" + ScriptArgument(Request("ctrlId")) + "','" & drow("PT_CODE") & "');"">" + GenFunction.HighlightWord(drow("PTC_DESC").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each drow As DataRow In otbl.Rows
@@ -160,7 +156,7 @@ Partial Class BL_AjaxRequest
 
             If CType(Request("ctrlId"), String) <> "" Then
                 For Each drow As DataRow In otbl.Rows
-                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertSalutation('" + drow("SaAlias").ToString().Replace("'", "\'") + "','" + JsAttributeArgument(Request("ctrlId")) + "','" & drow("SaCode") & "','" & drow("Sac_Sex") & "');"">" + GenFunction.HighlightWord(drow("SaAlias").ToString(), sWord, "") & "</a></li>")
+                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertSalutation('" + drow("SaAlias").ToString().Replace("'", "\'") + "','" + ScriptArgument(Request("ctrlId")) + "','" & drow("SaCode") & "','" & drow("Sac_Sex") & "');"">" + GenFunction.HighlightWord(drow("SaAlias").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each drow As DataRow In otbl.Rows
@@ -231,7 +227,7 @@ Partial Class BL_AjaxRequest
             If oDtDet.Rows.Count > 0 Then
                 StrReturn.AppendLine("<Ul>")
                 For Each drow As DataRow In oDtDet.Rows
-                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertLabList('" & JsArg(drow("LBC_DESC")) & "','" & drow("LB_CODE") & "');"">" + GenFunction.HighlightWord(drow("LBC_DESC").ToString(), SearchVal, "") & "</a></li>")
+                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertLabList('" & ScriptArgument(drow("LBC_DESC")) & "','" & drow("LB_CODE") & "');"">" + GenFunction.HighlightWord(drow("LBC_DESC").ToString(), SearchVal, "") & "</a></li>")
                 Next
                 StrReturn.AppendLine("</Ul>")
             Else
@@ -253,7 +249,7 @@ Partial Class BL_AjaxRequest
             If oDtDet.Rows.Count > 0 Then
                 StrReturn.AppendLine("<Ul>")
                 For Each drow As DataRow In oDtDet.Rows
-                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDiscountAuthorityList('" & JsArg(drow("DAC_DESC")) & "','" & drow("DA_CODE") & "');"">" + GenFunction.HighlightWord(drow("DAC_DESC").ToString(), SearchVal, "") & "</a></li>")
+                    StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDiscountAuthorityList('" & ScriptArgument(drow("DAC_DESC")) & "','" & drow("DA_CODE") & "');"">" + GenFunction.HighlightWord(drow("DAC_DESC").ToString(), SearchVal, "") & "</a></li>")
                 Next
                 StrReturn.AppendLine("</Ul>")
             Else

@@ -40,7 +40,7 @@ Partial Class BL_AjaxRequest
                     ' SearchVal is HTML-encoded like the alias so highlighting matches the encoded
                     ' text.
                     str.AppendLine("<li>" & _
-                            "<a href='javascript:void(0)' onclick=" & """" & "javascript:InsertProcCodeList('" & JsArg(rowitem("PDC_ALIAS")) & "','" & Server.UrlEncode(rowitem("PDC_DESC")) & "','" & JsArg(rowitem("PD_CODE")) & "','" & JsArg(rowitem("PDN_RATE")) & "','" & Server.UrlEncode(rowitem("PCC_DESC")) & "','" & JsArg(rowitem("insured")) & "','" & JsArg(rowitem("SC_APPROVALREQ")) & "','" & QTY.ToString & "','" & PDN_RATE.ToString & "','" & JsArg(rowitem("SC_APPROVALREQ")) & "','" & JsArg(rowitem("Slno")) & "','" & JsArg(rowitem("PCC_TYPE")) & "');" & """" & ">" & GenFunction.HighlightWord(Server.HtmlEncode(rowitem("PDC_ALIAS").ToString), Server.HtmlEncode(SearchVal), "") & "</a>" & _
+                            "<a href='javascript:void(0)' onclick=" & """" & "javascript:InsertProcCodeList('" & ScriptArgument(rowitem("PDC_ALIAS")) & "','" & Server.UrlEncode(rowitem("PDC_DESC")) & "','" & ScriptArgument(rowitem("PD_CODE")) & "','" & ScriptArgument(rowitem("PDN_RATE")) & "','" & Server.UrlEncode(rowitem("PCC_DESC")) & "','" & ScriptArgument(rowitem("insured")) & "','" & ScriptArgument(rowitem("SC_APPROVALREQ")) & "','" & QTY.ToString & "','" & PDN_RATE.ToString & "','" & ScriptArgument(rowitem("SC_APPROVALREQ")) & "','" & ScriptArgument(rowitem("Slno")) & "','" & ScriptArgument(rowitem("PCC_TYPE")) & "');" & """" & ">" & GenFunction.HighlightWord(Server.HtmlEncode(rowitem("PDC_ALIAS").ToString), Server.HtmlEncode(SearchVal), "") & "</a>" & _
                             "</li>")
                 Next
                 str.AppendLine("</Ul>")
@@ -72,13 +72,6 @@ Partial Class BL_AjaxRequest
             objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
-
-    Private Function JsArg(ByVal value As Object) As String
-        ' JavaScript-encode first so the value stays inside its single-quoted string, then
-        ' attribute-encode because the call sits in a double-quoted onclick; the browser undoes
-        ' the attribute encoding before running the script.
-        Return System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
-    End Function
 
 #End Region
 
