@@ -15,9 +15,6 @@ Partial Public Class BL_AjaxRequest
 
             Dim oGenFun As New GenFunction
             Dim billBLL As New Cylaza.Mediware.Cas.Domain.BillingBLL
-            Dim OutPatientBLL As New Cylaza.Mediware.Cas.Domain.OutPatientBLL
-            Dim feedbackBLL As New Cylaza.Mediware.Cas.Domain.PatientFeedBackBLL
-            Dim appointmentBLL As New Cylaza.Mediware.Cas.Domain.AppointmentBLL
             Dim To_date As Date
             Dim From_date As Date
             Dim dtToday As Date = Date.Today
@@ -29,9 +26,6 @@ Partial Public Class BL_AjaxRequest
             strCondition = ""
             Dim SettingsBLL As New Cylaza.Mediware.Cas.Domain.SettingsBLL
             Dim objHospitalSettingsDto As New Cylaza.Mediware.Cas.Core.HospitalSettingsDto
-            Dim RefBLL As New Cylaza.Mediware.Cas.Domain.ReferenceBLL
-            Dim objInvestigationBLL As New Cylaza.Mediware.Cas.Domain.InvestigationBLL
-            Dim DoctorBLL As New Cylaza.Mediware.Cas.Domain.DoctorBLL
             Dim HospitalDto As New Cylaza.Mediware.Cas.Core.HospitalDto
             Dim HospitalBLL As New Cylaza.Mediware.Cas.Domain.HospitalBLL
             Dim Criteria As New Cylaza.Mediware.Cas.Core.Criteria
@@ -56,7 +50,6 @@ Partial Public Class BL_AjaxRequest
                 ptno = objPatientBLL.PatientNumberConvert(ptno.Trim)
 
             End If
-            Dim dtConvertPt As New DataTable
             Condition = Condition & " and  BILLMAST.MH_CODE ='" & Session("HoCode") & "' and BILLMAST.ou_code = '" & Session("OutletCode") & "' "
             Condition = Condition & " and BILLMAST.US_CODE ='" & Session("UserCode") & "' "
 
@@ -179,9 +172,7 @@ Partial Public Class BL_AjaxRequest
                 Condition = Condition + "and BILLMAST.BMD_DATE between TO_DATE ('" & From_date.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " 00:00:00',  'dd/MM/yyyy hh24:mi:ss')  And TO_DATE ('" & To_date.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " 23:59:59',  'dd/MM/yyyy hh24:mi:ss')  "
             End If
             dtDBSearch = billBLL.BL_DashBoard(Condition)
-            Dim iNoOfBills As Integer = 0
             Dim iCount As Integer
-            Dim strCondition1 As String = ""
             Dim dtPendingRQ As New DataTable
             If Session("outletwise") = "Y" Then
                 strCondition = strCondition & "AND patprocdreqmst.pk_code is null and LB_CODE ='" & IIf(Session("OutletCode") <> Nothing, Session("OutletCode"), "") & "'"
@@ -196,13 +187,11 @@ Partial Public Class BL_AjaxRequest
 
 
             iCount = dtDBSearch.Rows.Count
-            iNoOfBills = iNoOfBills + iCount
             sb.AppendLine("  <div style='height:90%;overflow:auto;'>   <div class='SummaryMain'>       ")
             sb.AppendLine("     	<div class='SummaryCount'>" & iCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>Total Bills</div>          ")
             sb.AppendLine("     </div>")
             iCount = dtDBSearch.Select("[BMC_CACR]='C'").Count
-            iNoOfBills = iNoOfBills + iCount
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
             sb.AppendLine("     	<div class='SummaryCount'>" & iCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>Cash Bills</div>           ")
@@ -215,28 +204,24 @@ Partial Public Class BL_AjaxRequest
             sb.AppendLine("     </div>")
 
             iCount = dtDBSearch.Select("[BMC_CACR]='O'").Count
-            iNoOfBills = iNoOfBills + iCount
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
             sb.AppendLine("     	<div class='SummaryCount'>" & iCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>OP Credit Bills</div>        ")
             sb.AppendLine("     </div>")
 
             iCount = dtDBSearch.Select("[BMC_CACR]='I'").Count
-            iNoOfBills = iNoOfBills + iCount
             sb.AppendLine("      <div class='SummaryMain'>                                       ")
             sb.AppendLine("     	<div class='SummaryCount'>" & iCount & "</div> ")
             sb.AppendLine("         <div class='SummaryNote'>IP Credit Bills</div>        ")
             sb.AppendLine("     </div>  ")
 
             iCount = dtDBSearch.Select("[BMC_CACR]='M'").Count
-            iNoOfBills = iNoOfBills + iCount
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
             sb.AppendLine("     	<div class='SummaryCount'>" & iCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>Complimentary Bills</div>           ")
             sb.AppendLine("     </div> ")
 
             iCount = dtPendingRQ.Rows.Count
-            iNoOfBills = iNoOfBills + iCount
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
             sb.AppendLine("     	<div class='SummaryCount'>" & iCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>Pending Request</div>           ")

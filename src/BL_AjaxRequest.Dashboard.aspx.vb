@@ -36,7 +36,6 @@ Partial Public Class BL_AjaxRequest
         Dim WhereCond As String
         Dim dtTo As DateTime
         Dim dtToFilter As String = ""
-        Dim iCnt As Integer = 0
         WhereCond = ""
 
         Try
@@ -48,7 +47,6 @@ Partial Public Class BL_AjaxRequest
             Dim complimentaryTotal As Double = 0.00
             Dim inpatientCreditTotal As Double = 0.00
             Dim frmDt As DateTime
-            Bilflag = True
             If FromDate = "" Then
                 frmDt = DateTime.Today
             Else
@@ -184,7 +182,6 @@ Partial Public Class BL_AjaxRequest
             objStrBuilder.AppendLine(" </div> ")
 
             Dim Cnt As Integer = 0
-            Dim dtToFilters As String = ""
             Dim MydtPending As New DataTable
             ' When outlet-wise is "Y", pending requests are filtered by lab outlet and limited to
             ' rows with no pk_code. Otherwise they are filtered by head office. A missing session
@@ -205,7 +202,6 @@ Partial Public Class BL_AjaxRequest
 
             ' This count takes every returned row, whatever its payment or IP/OP code.
             Cnt = mydtBillFin.Rows.Count
-            iCnt = iCnt + Cnt
             objStrBuilder.AppendLine("  <div style='height:90%; overflow-y:scroll;'>   <div class='SummaryMain'>     ")
             objStrBuilder.AppendLine("     	<div class='SummaryCount'>" & Cnt & "</div>")
             objStrBuilder.AppendLine("         <div class='SummaryNote'>Today's Bills</div>          ")
@@ -213,14 +209,12 @@ Partial Public Class BL_AjaxRequest
 
             ' OP and IP counts split on BMC_IPOP. Rows with another value appear in neither count.
             Cnt = mydtBillFin.Select("[BMC_IPOP]='O'").Count
-            iCnt = iCnt + Cnt
             objStrBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
             objStrBuilder.AppendLine("     	<div class='SummaryCount'>" & Cnt & "</div>")
             objStrBuilder.AppendLine("         <div class='SummaryNote'>OP Bills</div>        ")
             objStrBuilder.AppendLine("     </div>")
 
             Cnt = mydtBillFin.Select("[BMC_IPOP]='I'").Count
-            iCnt = iCnt + Cnt
             objStrBuilder.AppendLine("      <div class='SummaryMain'>                                       ")
             objStrBuilder.AppendLine("     	<div class='SummaryCount'>" & Cnt & "</div> ")
             objStrBuilder.AppendLine("         <div class='SummaryNote'>IP Bills</div>        ")
@@ -233,21 +227,18 @@ Partial Public Class BL_AjaxRequest
             objStrBuilder.AppendLine("     </div>")
 
             Cnt = mydtBillFin.Select("[BMC_CACR]='C'").Count
-            iCnt = iCnt + Cnt
             objStrBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
             objStrBuilder.AppendLine("     	<div class='SummaryCount'>" & Cnt & "</div>")
             objStrBuilder.AppendLine("         <div class='SummaryNote'>Cash Bills</div>           ")
             objStrBuilder.AppendLine("     </div> ")
 
             Cnt = mydtBillFin.Select("[BMC_CACR]='M'").Count
-            iCnt = iCnt + Cnt
             objStrBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
             objStrBuilder.AppendLine("     	<div class='SummaryCount'>" & Cnt & "</div>")
             objStrBuilder.AppendLine("         <div class='SummaryNote'>Complimentary Bills</div>           ")
             objStrBuilder.AppendLine("     </div> ")
 
             Cnt = MydtPending.Rows.Count
-            iCnt = iCnt + Cnt
             objStrBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
             objStrBuilder.AppendLine("     	<div class='SummaryCount'>" & Cnt & "</div>")
             objStrBuilder.AppendLine("         <div class='SummaryNote'>Pending Request</div>           ")
@@ -261,7 +252,6 @@ Partial Public Class BL_AjaxRequest
             objStrBuilder.AppendLine(" </div> ")
 
             Response.Write(objStrBuilder.ToString())
-            Bilflag = True
 
         Catch ex As Exception
             objGen = New GenFunction

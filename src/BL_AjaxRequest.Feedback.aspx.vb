@@ -71,21 +71,14 @@ Partial Public Class BL_AjaxRequest
     Private Sub FB_GetPendingFeedBacksForCancel(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal Type As String = "I", Optional ByVal PatientId As String = "", Optional ByVal Flag As String = "", Optional ByVal Mode As String = "")
         Dim GenBLL As New GenFunction
         Dim oPatientFeedBackBLL As New PatientFeedBackBLL
-        Dim oOutPatientBLL As New OutPatientBLL
-        Dim oAppBLL As New AppointmentBLL
-        Dim dtOutPatList As New DataTable
         Dim dtOutPatListPending As New DataTable
         Dim sbDisplay As New System.Text.StringBuilder
         Dim dtActualFillDt As DateTime
         Dim dtActualToDate As DateTime
         Dim rowCount As Integer = 0
-        Dim htmlList As String = ""
         Dim oPatientBLL As New PatientBLL
         Dim oSettingsBLL As New SettingsBLL
         Dim oHospitalSettingsDto As New HospitalSettingsDto
-        Dim oReferBLL As New ReferenceBLL
-        Dim oInvesBLL As New InvestigationBLL
-        Dim oDocBLL As New DoctorBLL
         Try
             'Validate Date
             If FromDate = "" Then
@@ -195,7 +188,6 @@ Partial Public Class BL_AjaxRequest
                     sbDisplay.AppendLine("<td>" & HtmlText(dr("fb_AdmnDate")) & "</td>")
                     sbDisplay.AppendLine("<td>" & HtmlText(dr("fb_DiscDate")) & "</td>")
                 End If
-                htmlList = ""
                 ' Feedback Pending takes precedence over Action Pending. If neither flag matches,
                 ' no status cell is written for the row.
                 If dr("fb_PendStatus") = "Y" Then
@@ -209,7 +201,6 @@ Partial Public Class BL_AjaxRequest
                 ' Each row carries its fb_pfbSlNo in a hidden input beside its checkbox. Every row
                 ' repeats the same element ids.
                 sbDisplay.AppendLine("<td>   <input type ='hidden' id='hdnPfbSlNo' value='" & HtmlText(dr("fb_pfbSlNo")) & "' /></td>")
-                htmlList = ""
                 sbDisplay.AppendLine("</tr>")
 
             Next

@@ -19,29 +19,16 @@ Partial Public Class BL_AjaxRequest
         Dim _genFun As New GenFunction
         Dim _Date As Date
         Dim objHosSetDto As HospitalSettingsDto
-        Dim ObjInvestBll As InvestigationBLL
-        Dim ObjBIPPatient As InPatientBLL
-        Dim ObjBOPPatient As OutPatientBLL
         Dim objPatientFeedBackBLL As New PatientFeedBackBLL
-        ObjBOPPatient = New OutPatientBLL
-        Dim ObjBAppointment As New AppointmentBLL
-        ObjBIPPatient = New InPatientBLL
         Dim ObjDOPPatient As New DataTable
-        Dim ObjDAppointResult As New DataTable
         Dim ObjDIPPatient As New DataTable
         Dim stbHtml As New StringBuilder
-        Dim ObjBReference As Cylaza.Mediware.CAS.Domain.ReferenceBLL
         Dim ObjBSetting As Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim dRow As DataRow
-        Dim ObjBDoctor As DoctorBLL
         Dim viewIP As String = ""
-        Dim chk As String
         Dim slno As Integer = 0
         ObjBSetting = New Cylaza.Mediware.CAS.Domain.SettingsBLL
         objHosSetDto = New HospitalSettingsDto
-        ObjBReference = New Cylaza.Mediware.CAS.Domain.ReferenceBLL
-        ObjInvestBll = New InvestigationBLL
-        ObjBDoctor = New DoctorBLL
 
         Try
 
@@ -239,7 +226,6 @@ Partial Public Class BL_AjaxRequest
                         stbHtml.AppendLine("<td>" & HttpUtility.HtmlEncode(dRow("AdmitDate").ToString()) & "</td>")
                         viewIP = ""
                         stbHtml.AppendLine("<td></td>")
-                        chk = ""
                         stbHtml.AppendLine("<td style='text-align: center;'>" & HttpUtility.HtmlEncode(dRow("count").ToString()) & "</td>")
                         viewIP = viewIP & "data-ptno='" & dRow("PTC_MOBILE") & "' "
                         viewIP = ""

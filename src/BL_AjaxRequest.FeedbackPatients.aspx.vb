@@ -14,16 +14,7 @@ Partial Class BL_AjaxRequest
     ''' </summary>
     Private Sub FB_GetPatientsList(ByVal FromDate As String, ByVal Type As String)
         Dim GenFunc As New GenFunction
-        Dim objAppointment As AppointmentBLL
-        Dim objDoctor As DoctorBLL
-        Dim ObjInvestigation As InvestigationBLL
-        Dim ObjInPatient As InPatientBLL
-        Dim ObjOutPatient As OutPatientBLL
         Dim PatientFeedBack As New PatientFeedBackBLL
-        ObjOutPatient = New OutPatientBLL
-        objAppointment = New AppointmentBLL
-        ObjInPatient = New InPatientBLL
-        Dim dtOutPatientList As New DataTable
         Dim dtInPatientList As New DataTable
         Dim dtAppointmentList As New DataTable
         Dim TempStr As String
@@ -31,7 +22,6 @@ Partial Class BL_AjaxRequest
         Dim Frm, ToDate As DateTime
         Dim SNo As Integer = 0
         Dim status As String = ""
-        Dim ObjReference As ReferenceBLL
         Dim OpDate As String = ""
         Dim Tests As String()
         Dim objSetting As SettingsBLL
@@ -39,9 +29,6 @@ Partial Class BL_AjaxRequest
 
         objSetting = New SettingsBLL
         HOS = New HospitalSettingsDto
-        ObjReference = New ReferenceBLL
-        ObjInvestigation = New InvestigationBLL
-        objDoctor = New DoctorBLL
 
         Try
 

@@ -115,7 +115,6 @@ Partial Public Class BL_AjaxRequest
         Session.Add("HoCode", MHCode)
         Dim BillingBLL As New BillingBLL
         Dim dt As New DataTable
-        Dim dt1 As New DataTable
         Dim sb As New System.Text.StringBuilder
         If UserOutlet = "Y" Then
             dt = BillingBLL.GetUserWiseOutlets(MHCode, Session("UserCode"))

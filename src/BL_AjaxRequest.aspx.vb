@@ -27,12 +27,7 @@ Partial Public Class BL_AjaxRequest
         ' Today has a midnight time part, so sysdate holds only the date. It is refreshed on every
         ' request before any handler runs.
         sysdate = System.DateTime.Today
-        Dim sqlstr, stdesc, billFormat, ordName As String
         Dim GN As New GenFunction
-        sqlstr = ""
-        stdesc = ""
-        billFormat = ""
-        ordName = ""
         ' Len returns 0 for a missing (Nothing) session value, so a lapsed session and a blank
         ' user code both get the plain-text reply "Session Expired." and no lookup runs.
         If Len(Session("UserCode")) <= 0 Then

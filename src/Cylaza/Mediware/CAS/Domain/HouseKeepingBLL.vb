@@ -11,25 +11,4 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     End Class
 
-    ''' <summary>
-    ''' Business classes that the page creates but calls nothing on.
-    ''' </summary>
-    Public Class OutPatientBLL
-    End Class
-
-    Public Class AppointmentBLL
-    End Class
-
-    Public Class ReferenceBLL
-    End Class
-
-    Public Class InvestigationBLL
-    End Class
-
-    Public Class DoctorBLL
-    End Class
-
-    Public Class InPatientBLL
-    End Class
-
 End Namespace
