@@ -180,9 +180,9 @@ Partial Class BL_AjaxRequest
     Private Sub Billing_GetProcedureList(ByVal MhCode As String, ByVal OuCode As String, Optional ByVal SearchVal As String = "", Optional ByVal oDtDet As DataTable = Nothing)
         Dim oBillingBll As New BillingBLL
         Dim StrReturn As New StringBuilder
-        Dim Amount As Decimal = "0.00"
+        Dim Amount As Decimal = 0
         Dim decRate As String
-        Dim decUnit As Decimal = "1"
+        Dim decUnit As Decimal = 1
         decRate = ""
         Try
             If oDtDet Is Nothing Then oDtDet = oBillingBll.GetProcedureList(MhCode, OuCode, SearchVal.Replace("'", "''"))
@@ -194,7 +194,7 @@ Partial Class BL_AjaxRequest
                     Else
                         decRate = drow("PDN_RATE")
                     End If
-                    Amount = (Convert.ToDecimal(decRate.Trim.Trim("D"c)) * Convert.ToDecimal(decUnit.ToString.Trim.Trim("D"c)))
+                    Amount = (Convert.ToDecimal(decRate.Trim.Trim("D"c)) * decUnit)
                     StrReturn.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertProcList('" & drow("PDC_ALIAS") & "','" & Server.UrlEncode(drow("PDC_DESC")) & "','" & drow("PD_CODE") & "','" & drow("PDN_RATE") & "','" & Server.UrlEncode(drow("PCC_DESC")) & "','" & drow("insured") & "','" & drow("SC_APPROVALREQ") & "','" & decUnit.ToString() & "','" & Amount.ToString() & "','" & drow("Slno") & "','" & drow("sc_code") & "','" & drow("cpt_code") & "','" & drow("pcc_type") & "');"">" + GenFunction.HighlightWord(drow("PDC_DESC").ToString(), SearchVal, "") & "</a></li>")
                 Next
                 StrReturn.AppendLine("</Ul>")

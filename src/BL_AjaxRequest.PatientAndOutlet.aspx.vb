@@ -8,7 +8,7 @@ Partial Public Class BL_AjaxRequest
 
     Private Sub EMR_LoadPatientInfo(ByVal sPatientNo As String)
         Dim PatBO As New PatientBLL(), GF As GenFunction
-        Dim SettingsBLl As New SettingsBLL()
+        Dim oSettingsBLL As New SettingsBLL()
         Dim HspSettings As New HospitalSettingsDto()
         Dim ds As New DataTable()
         Dim Strui As New System.Text.StringBuilder()
@@ -17,7 +17,7 @@ Partial Public Class BL_AjaxRequest
         Try
             'Patient Basic Data from Registration Screen
 
-            HspSettings = SettingsBLl.GetHospitalSettings()
+            HspSettings = oSettingsBLL.GetHospitalSettings()
             ds = PatBO.GetPatientById(sPatientNo, "", "", "", "")
             If ds.Rows.Count = 0 Then
                 Exit Sub
@@ -168,7 +168,7 @@ Partial Public Class BL_AjaxRequest
     Private Sub BL_LoadPatientInfo(ByVal sPatientNo As String, Optional type As String = "")
         Dim PatBO As New PatientBLL(), GF As GenFunction
         Dim sex As String
-        Dim SettingsBLl As New SettingsBLL()
+        Dim oSettingsBLL As New SettingsBLL()
         Dim HspSettings As New HospitalSettingsDto()
         Dim ds As New DataTable()
         Dim Strui As New System.Text.StringBuilder()
@@ -176,10 +176,9 @@ Partial Public Class BL_AjaxRequest
         Dim sAge As String = ""
         Try
             'Patient Basic Data from Registration Screen
-            HspSettings = SettingsBLl.GetHospitalSettings()
+            HspSettings = oSettingsBLL.GetHospitalSettings()
             If sPatientNo.Trim.Length > 0 Then
-                Dim objPatientNumberConvert As New PatientBLL
-                sPatientNo = objPatientNumberConvert.PatientNumberConvert(sPatientNo.Trim())
+                sPatientNo = PatBO.PatientNumberConvert(sPatientNo.Trim())
                 RunScript("$('#txtPatientID').val('" + sPatientNo + "');", False)
             End If
 

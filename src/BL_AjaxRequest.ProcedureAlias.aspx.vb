@@ -18,9 +18,9 @@ Partial Class BL_AjaxRequest
         Dim objBillingBLL As New BillingBLL
 
         Dim str As New Text.StringBuilder
-        Dim PDN_RATE As Decimal = "0.00"
+        Dim PDN_RATE As Decimal = 0
         Dim _PDN_RATE As String
-        Dim QTY As Decimal = "1"
+        Dim QTY As Decimal = 1
         _PDN_RATE = ""
         Try
             If result Is Nothing Then result = objBillingBLL.GetProcedureAliasList(MhCode, OuCode, SearchVal)
@@ -36,7 +36,7 @@ Partial Class BL_AjaxRequest
 
                     ' Trim("D") strips leading and trailing D characters before conversion; QTY is
                     ' 1, so "150.00" gives 150.00.
-                    PDN_RATE = Convert.ToDecimal(_PDN_RATE.Trim.Trim("D")) * Convert.ToDecimal(QTY.ToString.Trim.Trim("D"))
+                    PDN_RATE = Convert.ToDecimal(_PDN_RATE.Trim.Trim("D")) * QTY
                     ' SearchVal is HTML-encoded like the alias so highlighting matches the encoded
                     ' text.
                     str.AppendLine("<li>" & _
