@@ -133,7 +133,7 @@ Public Class BillingTests
     End Sub
 
     <Fact>
-    Public Sub GetProcedureAleasListBySchemeCodePricesAndFiltersByTheScheme()
+    Public Sub GetProcedureAliasListBySchemeCodePricesAndFiltersByTheScheme()
         Procedures()
         SignIn()
         Dim html As String = Ask("Billing-GetProcedureAleasListBySchemeCode", "MhCode", "MH1", "OuCode", "OU1", "schemeCode", "SC1", "ipop", "O", "outletwiseitem", "N", "aliasbased", "Y", "categseletion", "N", "searchval", "xr")
